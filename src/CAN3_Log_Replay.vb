@@ -88,7 +88,7 @@ Public Class CAN3_Log_Replay
 
         ' The chosen folder is saved to the CAN3SimReplayFileName file, which the Load handler
         ' reads back as the next dialog's starting folder.
-        fileOpenDirectory = theDialog.FileName.Substring(0, theDialog.FileName.LastIndexOf("\"))
+        fileOpenDirectory = theDialog.FileName.Substring(0, theDialog.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar))
 
         CAN3SimReplayFileName = CAN3_Simulator.CAN3SimReplayFileName
         Dim Fs As New FileStream(CAN3SimReplayFileName, FileMode.Create)
@@ -234,7 +234,7 @@ Public Class CAN3_Log_Replay
         End If
         FileClose(2)
         Loading_File_Timer.Enabled = False
-        lbFileName.Text = theDialog.FileName.Substring(theDialog.FileName.LastIndexOf("\") + 1)
+        lbFileName.Text = theDialog.FileName.Substring(theDialog.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         LogFileDirectory = Mid(strLine, 1, Len(strLine) - Len(lbFileName.Text))
         file_ready = True
     End Sub
@@ -265,7 +265,7 @@ Public Class CAN3_Log_Replay
             Exit Sub
         End If
 
-        fileOpenDirectory = theDialog.FileName.Substring(0, theDialog.FileName.LastIndexOf("\"))
+        fileOpenDirectory = theDialog.FileName.Substring(0, theDialog.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar))
 
         CAN3SimReplayFileName = CAN3_Simulator.CAN3SimReplayFileName
         Dim Fs As New FileStream(CAN3SimReplayFileName, FileMode.Create)
@@ -349,7 +349,7 @@ Public Class CAN3_Log_Replay
         End If
         FileClose(2)
         Loading_File_Timer.Enabled = False
-        lbFileName.Text = theDialog.FileName.Substring(theDialog.FileName.LastIndexOf("\") + 1)
+        lbFileName.Text = theDialog.FileName.Substring(theDialog.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         LogFileDirectory = Mid(strLine, 1, Len(strLine) - Len(lbFileName.Text))
         file_ready = True
     End Sub
@@ -741,7 +741,7 @@ Public Class CAN3_Log_Replay
         SaveDataToAscFile(tempStr)
 
         'file saved.....
-        nLoc = tempStr.LastIndexOf("\") + 1
+        nLoc = tempStr.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1
         fileName = Mid(tempStr, nLoc + 1, Len(tempStr) - nLoc)
         fileName = "Sucessfully exported the data to File: " & fileName & vbNewLine & vbNewLine
         fileName = fileName & "Please note that due to the Windows OS limitation; "

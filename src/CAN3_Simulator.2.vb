@@ -26,7 +26,7 @@ Partial Public Class CAN3_Simulator
         Dim idx As Integer
         Dim newIniCANDatFile, txt, fname, value As String
 
-        fname = CurDir() & "\MathsFormula.dll"
+        fname = CurDir() & IO.Path.DirectorySeparatorChar & "MathsFormula.dll"
         If (File.Exists(fname) = False) Then
             txt = "File <MathsFormula.dll>  is missing from the root directory." & vbNewLine & vbNewLine
             txt = txt & "Please re-install this program. If problem persist, please conntact administration."

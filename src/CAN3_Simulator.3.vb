@@ -21,7 +21,7 @@ Partial Public Class CAN3_Simulator
         ' dialog leaves the current setup running.
         If (OPEN_Data_DIALOG.ShowDialog = DialogResult.OK And OPEN_Data_DIALOG.FileName.Length > 0) Then
             ' Store the directory of the opened file in the simulator INI file for next open
-            SimIniDirectory = OPEN_Data_DIALOG.FileName.Substring(0, OPEN_Data_DIALOG.FileName.LastIndexOf("\"))
+            SimIniDirectory = OPEN_Data_DIALOG.FileName.Substring(0, OPEN_Data_DIALOG.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar))
             ' FileMode.Create truncates the file, so it only ever holds the last directory,
             ' written without a trailing newline.
             Dim CAN3_SIM_INI As FileStream = New FileStream(CAN3SimIniFileName, FileMode.Create)

@@ -18,7 +18,7 @@ Public Class License_Agreement_Dialog
     Private Sub License_Agreement_Dialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim file_path As String
         ' The agreement file is expected in RootDir under this exact name.
-        file_path = CAN3_Simulator.RootDir & "\" & "EULA Full 101101 General.rtf" 'Full Version
+        file_path = CAN3_Simulator.RootDir & IO.Path.DirectorySeparatorChar & "EULA Full 101101 General.rtf" 'Full Version
 
         Me.Text = "End User License Agreement"
         If System.IO.File.Exists(file_path) Then

@@ -108,7 +108,7 @@ Module Module_DeviceKey
                             sourceFilename = CAN3_Simulator.OpenFileDialog1.FileName
                             'get filename only from path and name
                             For lowPos = Len(sourceFilename) To 1 Step -1
-                                If Mid(sourceFilename, lowPos, 1) = "\" Then
+                                If Mid(sourceFilename, lowPos, 1) = IO.Path.DirectorySeparatorChar Then
                                     Path_and_Name = Mid(sourceFilename, lowPos + 1, Len(sourceFilename) - lowPos)
                                     Exit For
                                 End If
