@@ -1888,10 +1888,9 @@ Add_Into_Database:
             Try
                 For count As Integer = 0 To bits - 1
                     Math.DivRem(lsb, 8, bit_pos)
-                    ' Same boundary step as the forward case: after bit 7, the walk moves to bit 0
-                    ' of the next lower byte index.
+                    ' After bit 7, the walk moves to bit 0 of the next lower byte index while lsb
+                    ' keeps counting, as Get_Raw_Data_Value reads it: lsb 8 is bit 0 of data(6).
                     If bit_pos.Equals(0) And Not count.Equals(0) Then
-                        lsb = lsb - 16
                         byte_pos = byte_pos - 1
                     End If
                     If (value And CLng(Math.Pow(2, count))) <> 0 Then
