@@ -18,7 +18,7 @@ Public Class ParameterFileTests
                      End Sub, dialogs)
         Assert.Equal({"EngineData", "Request"}, tabs)
         Assert.Equal({"EngineData", "Request"}, entries)
-        Assert.Equal({"Speed|0|16|F|1000(3E8h)|250 km/h|", "Mode|16|3|V|2(2h)| Run|", "Flags|24|4|B|5(5h)||", "Alive|32|4|AC|--|1 |", "Count|40|4|RC|--|1 cnt|", "Check|56|8|CS|--|(Live Update)|"}, rows)
+        Assert.Equal({"Speed|0|16|F|1000(3E8h)|250 km/h|", "Mode|16|3|V|2(2h)| Run|", "Flags|24|4|B|5(5h)||", "Alive|32|4|AC|--|1 |", "Count|40|4|RC|--|4 cnt|", "Check|56|8|CS|--|(Live Update)|"}, rows)
         Assert.Contains("Test Bench", caption)
         Assert.Equal(IO.Path.GetDirectoryName(path), lastFolder)
     End Sub

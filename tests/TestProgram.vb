@@ -75,7 +75,7 @@ Friend Module TestProgram
                                   "256,Mode,16,3,2,V,0=Off,1=Idle,2=Run,[7=Invalid]",
                                   "256,Flags,24,4,5,B,B0:Door,B1:Light,B2:Belt,B3:Lock",
                                   "256,Alive,32,4,1,AC",
-                                  "256,Count,40,4,1,RC,(D),cnt,50",
+                                  "256,Count,40,4,4,RC,(D),cnt,50,15=Stop",
                                   "256,Check,56,8,0,CS,B0^B1^B2",
                                   "@EVENT,512,Request,2,S,20,2",
                                   "512,Cmd,0,8,1,G,General command",
