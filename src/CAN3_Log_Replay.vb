@@ -654,6 +654,9 @@ Public Class CAN3_Log_Replay
         e As System.EventArgs) Handles MyBase.Load
 
         ProgressBar1.Value = 0
+        ' The window is hidden, not destroyed, when it closes, so the abort its closing set is
+        ' cleared here; otherwise the next load would stop at its first line.
+        abort = False
         Dim strFile As String = CAN3_Simulator.CAN3SimReplayFileName
         If (Not System.IO.File.Exists(strFile)) Then
             fileOpenDirectory = "C:\"
