@@ -149,7 +149,8 @@ Module Module_DeviceKey
         filename = Dir(CAN3_Simulator.fileDeviceDataDir & "\*.txt")
         Do While Not filename = ""
             If InStr(1, filename, ourEANserial, CompareMethod.Text) Then
-                Dim filepath As String = CAN3_Simulator.fileDeviceDataDir & "\" & filename
+                ' Dir gives the name relative to the folder of its pattern, as the platform splits it
+                Dim filepath As String = IO.Path.Combine(IO.Path.GetDirectoryName(CAN3_Simulator.fileDeviceDataDir & "\*.txt"), filename)
                 FileOpen(2, filepath, OpenMode.Input, OpenAccess.Read)
                 File_contents = LineInput(2)
                 FileClose(2)
