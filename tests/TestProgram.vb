@@ -15,7 +15,7 @@ Friend Module TestProgram
         Dim failure As Exception = Nothing
         Using dialogs
             AddHandler dialogs.Idle, Sub()
-                                         If Not started And main.Visible And dialogs.Captions.Count > 0 Then
+                                         If Not started And main.Visible And dialogs.Captions.Contains("Device Configuration") Then
                                              started = True
                                              main.BeginInvoke(New Action(Sub()
                                                                              Try
@@ -148,12 +148,12 @@ End Module
 
 ''' <summary>
 ''' While it lives, each modal form that opens on this thread gets the next answer queued for its
-''' caption, or is closed when there is none; the captions are kept in order. Idle is raised on
-''' each tick that found no new one.
+''' caption, or is closed when there is none; the captions are kept in order.
 ''' </summary>
 Friend Class DialogCloser
     Implements IDisposable
 
+    ''' <summary>Raised on a tick that found no modal form open.</summary>
     Public Event Idle()
     Public ReadOnly Captions As New List(Of String)
     Private ReadOnly Answers As New Dictionary(Of String, Queue(Of Action(Of Form)))
@@ -170,16 +170,21 @@ Friend Class DialogCloser
     End Sub
 
     Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-            If f.Modal AndAlso f.Visible AndAlso Seen.Add(f) Then
-                Captions.Add(f.Text)
-                Dim action As Action(Of Form) = Sub(d) d.Close()
-                If Answers.ContainsKey(f.Text) AndAlso Answers(f.Text).Count > 0 Then action = Answers(f.Text).Dequeue()
-                f.BeginInvoke(action, f)
-                Return
+        Dim anyOpen As Boolean = False
+        ' The newest first: an older one may still be opening beneath it
+        For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse().ToArray()
+            If f.Modal AndAlso f.Visible Then
+                anyOpen = True
+                If Seen.Add(f) Then
+                    Captions.Add(f.Text)
+                    Dim action As Action(Of Form) = Sub(d) d.Close()
+                    If Answers.ContainsKey(f.Text) AndAlso Answers(f.Text).Count > 0 Then action = Answers(f.Text).Dequeue()
+                    f.BeginInvoke(action, f)
+                    Return
+                End If
             End If
         Next
-        RaiseEvent Idle()
+        If Not anyOpen Then RaiseEvent Idle()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
