@@ -15,8 +15,11 @@ Public Class KeyCheckTests
                                  IO.File.WriteAllText(keyFile, keyFileLine)
                              End If
                              dialogs.Captions.Clear()
-                             result = App.Module_DeviceKey.Check_Device()
-                             If keyFile IsNot Nothing Then IO.File.Delete(keyFile)
+                             Try
+                                 result = App.Module_DeviceKey.Check_Device()
+                             Finally
+                                 If keyFile IsNot Nothing Then IO.File.Delete(keyFile)
+                             End Try
                          End Sub, dialogs)
         Finally
             Environment.SetEnvironmentVariable("CANLIB_EAN", Nothing)

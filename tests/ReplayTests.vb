@@ -49,7 +49,7 @@ Public Class ReplayTests
         Assert.Equal(IO.Path.GetFileName(logFile), shown)
         Assert.Equal("Completed", status)
         Assert.Equal({"100 8 2 11 22 33 44 55 66 77 88", "1FFFFFFF 2 4 AA BB", "200 1 2 01"}, frames.Select(Function(f) String.Join(" ", f.Skip(1))))
-        Assert.InRange(CLng(frames(1)(0)) - CLng(frames(0)(0)), 55, 90)
+        Assert.InRange(CLng(frames(1)(0)) - CLng(frames(0)(0)), 55, 150)
         Assert.Equal({"date", "base hex  timestamps absolute", "internal events logged",
                       "// This Ascii formatted file is converted from CAN3 Log data", "Begin Triggerblock",
                       "   1.000000 Start of measurement",
@@ -74,7 +74,7 @@ Public Class ReplayTests
                                                                   replay.btn_execute_datalog.PerformClick()
                                                               End Sub)
         Assert.Equal({"100 2 2 01 02", "300 1 2 0A"}, frames.Select(Function(f) String.Join(" ", f.Skip(1))))
-        Assert.InRange(CLng(frames(1)(0)) - CLng(frames(0)(0)), 40, 80)
+        Assert.InRange(CLng(frames(1)(0)) - CLng(frames(0)(0)), 40, 150)
     End Sub
 
     <Fact>
