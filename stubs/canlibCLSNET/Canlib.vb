@@ -30,8 +30,8 @@ Public Class Canlib
     Public Const canMSG_EXT As Integer = 4
     Public Const canMSG_WAKEUP As Integer = 8
 
-    Public Const canCHANNELDATA_CARD_TYPE As Integer = 4
-    Public Const canCHANNELDATA_CARD_NUMBER As Integer = 5
+    Private Const canCHANNELDATA_CARD_TYPE As Integer = 4
+    Private Const canCHANNELDATA_CARD_NUMBER As Integer = 5
     Public Const canCHANNELDATA_CARD_SERIAL_NO As Integer = 7
     Public Const canCHANNELDATA_CARD_UPC_NO As Integer = 11
 
