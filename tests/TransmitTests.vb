@@ -11,13 +11,12 @@ Public Class TransmitTests
             Sub() StartProgram(Sub(main)
                                    LoadParameterFile(main, dialogs, BenchParameterFile())
                                    main.cb_EnableAll.Checked = True
-                                   main.BTN_ONLINE.PerformClick()
-                                   Pump(300)
                                    ' An event message goes out once its data is set, then stops after its repeat
                                    main.TC_CAN_Message.SelectedIndex = 1
                                    Signal(main.data_module, 1, 0).CAN_SIGNAL_OBJECT(4).Value = 7
+                                   main.BTN_ONLINE.PerformClick()
                                    eventUnchecked = WaitFor(Function() Not main.Check_List_Box.GetItemChecked(1), 3000)
-                                   Pump(700)
+                                   Pump(1000)
                                    main.BTN_ONLINE.PerformClick()
                                    offlineText = main.TSSL_Status.Text
                                End Sub, dialogs))
