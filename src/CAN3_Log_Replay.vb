@@ -209,7 +209,17 @@ Public Class CAN3_Log_Replay
                             bFirstPass_tab = False
                         End If
 
-                        PopulateLogData(TextStr, nDataIdx)
+                        ' A line that fails to convert drops the load, as the limit below does.
+                        Try
+                            PopulateLogData(TextStr, nDataIdx)
+                        Catch ex As Exception
+                            MsgBox(ex.Message, MsgBoxStyle.Critical, "Warning")
+                            Loading_File_Timer.Enabled = False
+                            lbFileName.Text = "File Not Loaded"
+                            file_ready = False
+                            FileClose(2)
+                            Exit Sub
+                        End Try
 
                         ' Reaching nArraySize records drops the load: file_ready stays False,
                         ' though the buffer keeps what was parsed.
@@ -314,6 +324,7 @@ Public Class CAN3_Log_Replay
                     If InStr(TextStr, "Rx") <> 0 Or InStr(TextStr, "Tx") <> 0 Then
                         bFirstLine = False
                         AscHeader(ii_base) = "// Note: Data is conveted from an ASCii file with accurancy of 1ms"
+                        AscHeader(ii_base + 1) = ""
                     Else
                         AscHeader(ii_base) = TextStr
                         ii_base = ii_base + 1
@@ -329,7 +340,16 @@ Public Class CAN3_Log_Replay
                         TextStr = Replace(TextStr, s_tab, " ")
                     End If
 
-                    PopulateAscData(TextStr, nDataIdx)
+                    Try
+                        PopulateAscData(TextStr, nDataIdx)
+                    Catch ex As Exception
+                        MsgBox(ex.Message, MsgBoxStyle.Critical, "Warning")
+                        Loading_File_Timer.Enabled = False
+                        lbFileName.Text = "File Not Loaded"
+                        file_ready = False
+                        FileClose(2)
+                        Exit Sub
+                    End Try
 
                     If nDataIdx >= nArraySize Then
                         MsgBox("The Replay is limited to 1,000,000 lines, please fix the replay file and try again!", MsgBoxStyle.Critical, "Warning")
@@ -441,7 +461,8 @@ Public Class CAN3_Log_Replay
             strLine = Mid(T, 1, iCount - 1)
             T = Strings.Right(T, Len(T) - iCount)
         End If
-        GetHexValue = Convert.ToUInt32(strLine, 16)
+        ' An extended ID is written with a trailing "x", as in "18FEF100x"; the hex digits are read.
+        GetHexValue = Convert.ToUInt32(strLine.TrimEnd("x"c), 16)
     End Function
 
     ''' <summary>
@@ -588,14 +609,14 @@ Public Class CAN3_Log_Replay
             Data_Log_Transmit_Duration = data_log(iLoop, nPosTime)
             ' The interval passed on is the gap from this record's time to the next record's time,
             ' both in ms: times 1200 then 1250 give 50. The last record, with nothing after it,
-            ' gets a gap of 0.
+            ' and a record followed by an earlier time get a gap of 0.
             If (iLoop < nArraySize) And data_log(iLoop + 1, nPosID) <> nDataEnd Then
                 temp_duration = data_log(iLoop + 1, nPosTime)
             Else
                 temp_duration = Data_Log_Transmit_Duration
             End If
             If (temp_duration < Data_Log_Transmit_Duration) Then
-                temp_duration = 0
+                Data_Log_Transmit_Duration = 0
             Else
                 Data_Log_Transmit_Duration = temp_duration - Data_Log_Transmit_Duration
             End If

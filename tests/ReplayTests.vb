@@ -78,6 +78,36 @@ Public Class ReplayTests
     End Sub
 
     <Fact>
+    Public Sub AscFile_LoadsAfterAMalformedLog_AndExportsItsOwnHeader()
+        Dim dialogs As New DialogCloser
+        Dim ascFile As String = IO.Path.ChangeExtension(IO.Path.GetTempFileName(), ".asc")
+        Dim exported As String = IO.Path.ChangeExtension(IO.Path.GetTempFileName(), ".asc")
+        IO.File.WriteAllLines(ascFile, {"date Tue Dec 15 10:11:12 am 2026",
+                                        "   2.000000 1  18FEF100x       Rx   d 1 01",
+                                        "   1.000000 1  100             Rx   d 1 02"})
+        Dim failed As String = Nothing
+        dialogs.Answer("Open", ChooseFile(WriteLog("100 8 ZZ 0 0 0 0 0 0 0 0")))
+        dialogs.Answer("Open", ChooseFile(ascFile))
+        dialogs.Answer("Create/Save As", ChooseFile(exported))
+        Dim frames As List(Of String()) = WithReplay(dialogs, Sub(replay)
+                                                                  replay.LoadDataLogFileToolStripMenuItem.PerformClick()
+                                                                  failed = replay.lbFileName.Text
+                                                                  replay.LoadDataAscFileToolStripMenuItem.PerformClick()
+                                                                  replay.btn_execute_datalog.PerformClick()
+                                                                  replay.ToolStripMenuExportAsc.PerformClick()
+                                                              End Sub)
+        Assert.Equal("File Not Loaded", failed)
+        Assert.Equal({"18FEF100 1 4 01", "100 1 2 02"}, frames.Select(Function(f) String.Join(" ", f.Skip(1))))
+        ' A time earlier than the one before gives no wait
+        Assert.InRange(CLng(frames(1)(0)) - CLng(frames(0)(0)), 0, 500)
+        ' The header is the .asc file's own, with none of the failed .log load's lines
+        Assert.Equal({"date Tue Dec 15 10:11:12 am 2026", "// Note: Data is conveted from an ASCii file with accurancy of 1ms",
+                      "   2.000000 1 18FEF100        Rx   d 1 01                       ID = 419361024",
+                      "   1.000000 1 100             Rx   d 1 02                       ID = 256",
+                      "End Triggerblock"}, IO.File.ReadAllLines(exported))
+    End Sub
+
+    <Fact>
     Public Sub Replay_PausesResumesAndStops()
         Dim dialogs As New DialogCloser
         dialogs.Answer("Open", ChooseFile(WriteLog("101 1 1 0 0 0 0 0 0 0 0", "102 1 2 0 0 0 0 0 0 0 300",
