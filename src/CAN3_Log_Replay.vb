@@ -205,7 +205,7 @@ Public Class CAN3_Log_Replay
                             End If
                             strDate = Space(3) & (Strings.Left(strTime, Len(strTime) - 6)) & "."
                             strDate = strDate & Strings.Right(strTime, 6)
-                            AscHeader(5) = Strings.Right(strDate, 11) & " Start of measurement"
+                            AscHeader(5) = Strings.Right(strDate, Math.Max(11, Len(strDate) - 3)) & " Start of measurement"
                             bFirstPass_tab = False
                         End If
 
@@ -817,10 +817,10 @@ Public Class CAN3_Log_Replay
                 tempStr = Strings.Right(tempStr, 7)
             End If
             tempStr = Space(3) & tempStr
-            tempStr = Strings.Right(tempStr, 10)
+            tempStr = Strings.Right(tempStr, Math.Max(10, Len(tempStr) - 3))
             tmpTimeStr = Strings.Right(tempStr, 6)
 
-            tempStr = Strings.Left(tempStr, 4) & "." & tmpTimeStr
+            tempStr = Strings.Left(tempStr, Len(tempStr) - 6) & "." & tmpTimeStr
             buf = tempStr & " 1"
             tempStr = Trim(Hex(Convert.ToInt32(Buf_LogData(ii, nPosID)))) & Space(13)
             tempStr = Space(1) & Strings.Left(tempStr, 15)
