@@ -299,9 +299,9 @@ Public Class CAN_TX
 #End Region
 #Region "   Declaration of Subroutines Functionalities "
     ''' <summary>
-    ''' Status is set before branching so the loop keeps running. A live thread is taken as
-    ''' suspended and resumed. Otherwise a new background thread is built, since a finished thread
-    ''' cannot be started again.
+    ''' Status is set before branching so the loop keeps running. A suspended thread is resumed
+    ''' and a running one is left as it is. Otherwise a new background thread is built, since a
+    ''' finished or aborted thread cannot be started again.
     ''' </summary>
     Public Sub Start_TX_Routine()
         Me.TX_Routine_Status = True
@@ -312,9 +312,9 @@ Public Class CAN_TX
             Me.TX_Routine_Thread.Start()
         Else
 
-            If Me.TX_Routine_Thread.IsAlive Then 'THREAD IS SUSPENDED
+            If (Me.TX_Routine_Thread.ThreadState And ThreadState.Suspended) <> 0 Then 'THREAD IS SUSPENDED
                 Me.TX_Routine_Thread.Resume() 'STARTS THE SUSPENDED THREAD
-            Else
+            ElseIf Not Me.TX_Routine_Thread.IsAlive Or (Me.TX_Routine_Thread.ThreadState And ThreadState.AbortRequested) <> 0 Then
                 Me.TX_Routine_Thread = New Thread(AddressOf Me.TX_Routine)
                 Me.TX_Routine_Thread.IsBackground = True
                 Me.TX_Routine_Status = True
@@ -325,7 +325,7 @@ Public Class CAN_TX
     End Sub
     ''' <summary>
     ''' Abort raises ThreadAbortException in the thread, and clearing the status also ends the loop.
-    ''' A later Start_TX_Routine builds a new thread once this one is no longer alive.
+    ''' A later Start_TX_Routine builds a new thread, even while this one is still ending.
     ''' </summary>
     Public Sub Stop_TX_Routine()
 

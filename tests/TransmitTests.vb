@@ -15,6 +15,8 @@ Public Class TransmitTests
                                    main.TC_CAN_Message.SelectedIndex = 1
                                    Signal(main.data_module, 1, 0).CAN_SIGNAL_OBJECT(4).Value = 7
                                    main.BTN_ONLINE.PerformClick()
+                                   ' Starting again while sending changes nothing
+                                   main.tx_module.Start_TX_Routine()
                                    eventUnchecked = WaitFor(Function() Not main.Check_List_Box.GetItemChecked(1), 3000)
                                    Pump(1000)
                                    main.BTN_ONLINE.PerformClick()
