@@ -193,73 +193,76 @@ Public Class CAN_TX
 
         While Me.TX_Routine_Status ' Loops until thread is destroyed 
 
-            For k As Integer = 0 To Me.Message_List.Length - 1 'Loops through each can message in this class
+            ' Add_Message and Remove_Message wait for the pass to end before replacing the list.
+            SyncLock Me
+                For k As Integer = 0 To Me.Message_List.Length - 1 'Loops through each can message in this class
 
-                ' DLC > 0 skips the placeholder slot and any slot still at -1.
-                If Me.Message_List(k).Buffer_DLC > 0 Then ' Read values in arraylist (CAN Message List)
-                    If Me.Message_List(k).Buffer_Enable Then 'CHECK IF CAN MESSAGE IS ENABLED
-                        QueryPerformanceCounter(Me.lend) 'Long (stops Timer) at this point
-                        ' Ticks become milliseconds, and the Double result is rounded into a Long.
-                        ' With 10,000,000 Hz, a gap of 500,000 ticks gives 50 ms.
-                        Dim milliseconds As Long = ((Me.lend - Me.Message_List(k).Buffer_Counter) * 1000S) / Me.lFrequency 'used to get elapsed time of each messages
+                    ' DLC > 0 skips the placeholder slot and any slot still at -1.
+                    If Me.Message_List(k).Buffer_DLC > 0 Then ' Read values in arraylist (CAN Message List)
+                        If Me.Message_List(k).Buffer_Enable Then 'CHECK IF CAN MESSAGE IS ENABLED
+                            QueryPerformanceCounter(Me.lend) 'Long (stops Timer) at this point
+                            ' Ticks become milliseconds, and the Double result is rounded into a Long.
+                            ' With 10,000,000 Hz, a gap of 500,000 ticks gives 50 ms.
+                            Dim milliseconds As Long = ((Me.lend - Me.Message_List(k).Buffer_Counter) * 1000S) / Me.lFrequency 'used to get elapsed time of each messages
 
-                        'CHECK IF TIME ELAPSED FOR THIS TIME IS SUITABLE TO TRANSMIT (INTERVAL BETWEEN MESSAGES)
-                        If milliseconds >= Me.Message_List(k).Buffer_Interval Then
+                            'CHECK IF TIME ELAPSED FOR THIS TIME IS SUITABLE TO TRANSMIT (INTERVAL BETWEEN MESSAGES)
+                            If milliseconds >= Me.Message_List(k).Buffer_Interval Then
 
-                            QueryPerformanceCounter(Me.lcurrent)
-                            ' The timestamp is taken at send time, so the next interval counts
-                            ' from here and a late pass delays later sends.
-                            Me.Message_List(k).Buffer_Counter = Me.lcurrent 'RESETS TIMER!!! (Counter)
-                            ' Type True is an alive-counter message sent every interval.
-                            ' CS_Counter_Check is raised before the send and Alive_Counter_Reset
-                            ' after it.
-                            If Me.Message_List(k).Buffer_Type Then 'CHECKS FOR ALIVE COUNTER BOOLEAN
-                                '<----- FOR ALIVE COUNTER ---- >
-                                'CHECK FOR LATEST UPDATE OF MESSAGE, IF CURRENT_DATA is EMPTY, IT WILL SEND PREVIOUS_DATA ELSE
-                                RaiseEvent CS_Counter_Check(Me.Message_List(k).Buffer_CANID)
-                                If Me.Message_List(k).Buffer_Current_Data Is Nothing Then
-                                    Transmit_With_Interval(Me.Message_List(k).Buffer_CANID, Me.Message_List(k).Buffer_DLC, _
-                                    Me.Message_List(k).Buffer_Previous_Data, 0, 1, Me.Message_List(k).Buffer_Extension)
-                                Else
-                                    ' The sent data becomes previous and current is cleared, so
-                                    ' the next pass can tell whether Update_TX_Buffer supplied
-                                    ' fresh data.
-                                    Transmit_With_Interval(Me.Message_List(k).Buffer_CANID, Me.Message_List(k).Buffer_DLC, _
-                                    Me.Message_List(k).Buffer_Current_Data, 0, 1, Me.Message_List(k).Buffer_Extension)
-                                    'COPY CURRENT DATA TO PREVIOUS DATA
-                                    Me.Message_List(k).Buffer_Previous_Data = Me.Message_List(k).Buffer_Current_Data
-                                    'CLEAR CURRENT DATA
-                                    Me.Message_List(k).Buffer_Current_Data = Nothing
-                                End If
-                                'RESETS ALIVE COUNTER EVERY MSG INTERVAL
-                                RaiseEvent Alive_Counter_Reset(Me.Message_List(k).Buffer_CANID)
-
-                            ElseIf Not Me.Message_List(k).Buffer_Current_Data Is Nothing Then
-                                '<------------ FOR CHECKSUM ------------>
-                                RaiseEvent CS_Counter_Check(Me.Message_List(k).Buffer_CANID)
-                                ' Current data is not cleared here, so a checksum message resends
-                                ' the same bytes every interval until updated.
-                                Transmit_With_Interval(Me.Message_List(k).Buffer_CANID, Me.Message_List(k).Buffer_DLC, _
+                                QueryPerformanceCounter(Me.lcurrent)
+                                ' The timestamp is taken at send time, so the next interval counts
+                                ' from here and a late pass delays later sends.
+                                Me.Message_List(k).Buffer_Counter = Me.lcurrent 'RESETS TIMER!!! (Counter)
+                                ' Type True is an alive-counter message sent every interval.
+                                ' CS_Counter_Check is raised before the send and Alive_Counter_Reset
+                                ' after it.
+                                If Me.Message_List(k).Buffer_Type Then 'CHECKS FOR ALIVE COUNTER BOOLEAN
+                                    '<----- FOR ALIVE COUNTER ---- >
+                                    'CHECK FOR LATEST UPDATE OF MESSAGE, IF CURRENT_DATA is EMPTY, IT WILL SEND PREVIOUS_DATA ELSE
+                                    RaiseEvent CS_Counter_Check(Me.Message_List(k).Buffer_CANID)
+                                    If Me.Message_List(k).Buffer_Current_Data Is Nothing Then
+                                        Transmit_With_Interval(Me.Message_List(k).Buffer_CANID, Me.Message_List(k).Buffer_DLC, _
+                                        Me.Message_List(k).Buffer_Previous_Data, 0, 1, Me.Message_List(k).Buffer_Extension)
+                                    Else
+                                        ' The sent data becomes previous and current is cleared, so
+                                        ' the next pass can tell whether Update_TX_Buffer supplied
+                                        ' fresh data.
+                                        Transmit_With_Interval(Me.Message_List(k).Buffer_CANID, Me.Message_List(k).Buffer_DLC, _
                                         Me.Message_List(k).Buffer_Current_Data, 0, 1, Me.Message_List(k).Buffer_Extension)
-                                ' The counter steps down once per send to -1, and the next send
-                                ' raises Repeat_Completed and reloads it. With repeat 3 the event
-                                ' fires on the 5th, 10th and 15th sends.
-                                If Not Me.Message_List(k).Buffer_Repeat_Counter < 0 Then
-                                    Me.Message_List(k).Buffer_Repeat_Counter -= 1
-                                Else
-                                    RaiseEvent Repeat_Completed(Me.Message_List(k).Buffer_CANID)
-                                    Me.Message_List(k).Buffer_Repeat_Counter = Me.Message_List(k).Buffer_Repeat
-                                End If
-                            End If
-                        Else
-                            ' Raised on every pass where this message's interval has not elapsed,
-                            ' so it fires many times between sends.
-                            RaiseEvent Alive_Counter_Check(Me.Message_List(k).Buffer_CANID)
-                        End If
+                                        'COPY CURRENT DATA TO PREVIOUS DATA
+                                        Me.Message_List(k).Buffer_Previous_Data = Me.Message_List(k).Buffer_Current_Data
+                                        'CLEAR CURRENT DATA
+                                        Me.Message_List(k).Buffer_Current_Data = Nothing
+                                    End If
+                                    'RESETS ALIVE COUNTER EVERY MSG INTERVAL
+                                    RaiseEvent Alive_Counter_Reset(Me.Message_List(k).Buffer_CANID)
 
+                                ElseIf Not Me.Message_List(k).Buffer_Current_Data Is Nothing Then
+                                    '<------------ FOR CHECKSUM ------------>
+                                    RaiseEvent CS_Counter_Check(Me.Message_List(k).Buffer_CANID)
+                                    ' Current data is not cleared here, so a checksum message resends
+                                    ' the same bytes every interval until updated.
+                                    Transmit_With_Interval(Me.Message_List(k).Buffer_CANID, Me.Message_List(k).Buffer_DLC, _
+                                            Me.Message_List(k).Buffer_Current_Data, 0, 1, Me.Message_List(k).Buffer_Extension)
+                                    ' The counter steps down once per send to -1, and the next send
+                                    ' raises Repeat_Completed and reloads it. With repeat 3 the event
+                                    ' fires on the 5th, 10th and 15th sends.
+                                    If Not Me.Message_List(k).Buffer_Repeat_Counter < 0 Then
+                                        Me.Message_List(k).Buffer_Repeat_Counter -= 1
+                                    Else
+                                        RaiseEvent Repeat_Completed(Me.Message_List(k).Buffer_CANID)
+                                        Me.Message_List(k).Buffer_Repeat_Counter = Me.Message_List(k).Buffer_Repeat
+                                    End If
+                                End If
+                            Else
+                                ' Raised on every pass where this message's interval has not elapsed,
+                                ' so it fires many times between sends.
+                                RaiseEvent Alive_Counter_Check(Me.Message_List(k).Buffer_CANID)
+                            End If
+
+                        End If
                     End If
-                End If
-            Next
+                Next
+            End SyncLock
 
 
         End While
@@ -352,8 +355,10 @@ Public Class CAN_TX
         new_buffer.Buffer_Type = type
         new_buffer.Buffer_Current_Data = Nothing
         ' Grows the array by one slot and keeps the existing entries.
-        ReDim Preserve Me.Message_List(Me.Message_List.Length)
-        Me.Message_List(Me.Message_List.Length - 1) = new_buffer
+        SyncLock Me
+            ReDim Preserve Me.Message_List(Me.Message_List.Length)
+            Me.Message_List(Me.Message_List.Length - 1) = new_buffer
+        End SyncLock
 
     End Sub
     ''' <summary>
@@ -361,15 +366,17 @@ Public Class CAN_TX
     ''' rebuilt because it cannot shrink in place.
     ''' </summary>
     Public Sub Remove_Message(ByVal id As Integer)
-        Dim arr As ArrayList = New ArrayList(Me.Message_List)
-        For k As Integer = 0 To arr.Count - 1
-            ' Item returns Object, so Buffer_CANID is resolved late under Option Strict Off.
-            If arr.Item(k).Buffer_CANID.Equals(id) Then
-                arr.RemoveAt(k)
-                Exit For
-            End If
-        Next
-        Me.Message_List = CType(arr.ToArray(GetType(Buffer_CAN)), Buffer_CAN())
+        SyncLock Me
+            Dim arr As ArrayList = New ArrayList(Me.Message_List)
+            For k As Integer = 0 To arr.Count - 1
+                ' Item returns Object, so Buffer_CANID is resolved late under Option Strict Off.
+                If arr.Item(k).Buffer_CANID.Equals(id) Then
+                    arr.RemoveAt(k)
+                    Exit For
+                End If
+            Next
+            Me.Message_List = CType(arr.ToArray(GetType(Buffer_CAN)), Buffer_CAN())
+        End SyncLock
     End Sub
 #End Region
 End Class
