@@ -381,8 +381,9 @@ Module Kvaser_Functions
 
         Next
 
-        ' The library is unloaded here, so it is not left initialized after this call.
-        canlibCLSNET.Canlib.canUnloadLibrary()
+        ' The library is unloaded here, so it is not left initialized after this call, unless a
+        ' channel is active: unloading would close its handle.
+        If Not KF_ACTIVATED Then canlibCLSNET.Canlib.canUnloadLibrary()
 
         Return hardware_count
     End Function
@@ -494,7 +495,7 @@ Module Kvaser_Functions
         Next
 
         ' Unloaded again at the end, as in No_Of_Hardware.
-        canlibCLSNET.Canlib.canUnloadLibrary()
+        If Not KF_ACTIVATED Then canlibCLSNET.Canlib.canUnloadLibrary()
 
         Return hardware_info
     End Function
