@@ -93,6 +93,7 @@ Module Kvaser_Functions
             tx_can_status = canlibCLSNET.Canlib.canSetBusParams(tx_hnd0, bRate, tseg1, tseg2, sjw, noOfSample, 0)
 
             If tx_can_status <> canlibCLSNET.Canlib.canStatus.canOK Then
+                canlibCLSNET.Canlib.canClose(tx_hnd0)
                 KF_ACTIVATED = False
                 Return 0
             End If
@@ -101,6 +102,7 @@ Module Kvaser_Functions
             ' when both steps succeed.
             tx_can_status = canlibCLSNET.Canlib.canBusOn(tx_hnd0)
             If tx_can_status <> canlibCLSNET.Canlib.canStatus.canOK Then
+                canlibCLSNET.Canlib.canClose(tx_hnd0)
                 KF_ACTIVATED = False
                 Return 0
             End If
@@ -130,12 +132,14 @@ Module Kvaser_Functions
             tx_can_status = canlibCLSNET.Canlib.canSetBusParams(tx_hnd0, bRate, 0, 0, 0, 0, 0)
 
             If tx_can_status <> canlibCLSNET.Canlib.canStatus.canOK Then
+                canlibCLSNET.Canlib.canClose(tx_hnd0)
                 KF_ACTIVATED = False
                 Return 0
             End If
 
             tx_can_status = canlibCLSNET.Canlib.canBusOn(tx_hnd0)  'makes a CAN root available - puts the interface on the CAN bus.
             If tx_can_status <> canlibCLSNET.Canlib.canStatus.canOK Then
+                canlibCLSNET.Canlib.canClose(tx_hnd0)
                 KF_ACTIVATED = False
                 Return 0
             End If
