@@ -94,12 +94,12 @@ Partial Public Class CAN3_Simulator
 
                     idx = InStr(1, newIniCANDatFile, ":")
                     txt = Trim(Strings.Left(newIniCANDatFile, idx))
-                    ' InStr is 1-based, so idx is the 0-based index just past the colon and idx +
-                    ' 1 also skips one separator character. For "DeviceBaudrateIdx: 3", idx is 18,
-                    ' the key is "DeviceBaudrateIdx:" and the value is "3". A line without a colon
-                    ' gives an empty key and matches no case. A line ending in its colon makes
-                    ' Substring throw.
-                    value = Trim(newIniCANDatFile.Substring(idx + 1, newIniCANDatFile.Length - idx - 1))
+                    ' InStr is 1-based, so idx + 2 is the 1-based position after the colon and one
+                    ' separator character. For "DeviceBaudrateIdx: 3", idx is 18, the key is
+                    ' "DeviceBaudrateIdx:" and the value is "3". A line without a colon gives an
+                    ' empty key and matches no case; a blank line or one ending in its colon gives
+                    ' an empty value.
+                    value = Trim(Mid(newIniCANDatFile, idx + 2))
 
                     Select Case txt
                         Case "DeviceBaudrateIdx:"
