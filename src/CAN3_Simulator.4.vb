@@ -20,8 +20,8 @@ Partial Public Class CAN3_Simulator
         For i As Integer = 0 To data_module.CAN_Database(TC_CAN_Message.SelectedIndex).CAN_SIGNAL_TABLE.Items.Count - 1 Step +1
             data_module.CAN_Database(TC_CAN_Message.SelectedIndex).CAN_SIGNAL_TABLE.Items.Item(i).Selected = False
         Next
-        ' Checked the first one (default)
-        data_module.CAN_Database(TC_CAN_Message.SelectedIndex).CAN_SIGNAL_TABLE.Items.Item(0).Selected = True
+        ' Checked the first one (default), if the message has any signal
+        If data_module.CAN_Database(TC_CAN_Message.SelectedIndex).CAN_SIGNAL_TABLE.Items.Count > 0 Then data_module.CAN_Database(TC_CAN_Message.SelectedIndex).CAN_SIGNAL_TABLE.Items.Item(0).Selected = True
 
     End Sub
 
