@@ -532,22 +532,22 @@ Public Class CAN3_Log_Replay
                 Exit Sub
             End If
         End If
-        ' Paused (enable) continues from DL_Index. Any other state except running (disable), such
-        ' as complete, starts over at row 0. While running, the click does nothing.
-        If (DATA_LOG_STATUS = CAN_TX_OBJ.enable) Then
+        ' Paused continues from DL_Index. Any other state except running, such as stopped, starts
+        ' over at row 0. While running, the click does nothing.
+        If (DATA_LOG_STATUS = LogData_Pause) Then
             Kvaser_Functions.manual_stop = False
             ToolStripStatusLabel2.Text = "Replay continue"
             btn_PauseResume_datalog.Enabled = True
             btn_PauseResume_datalog.Select()
             Log_Data_Replay(Buf_LogData)
-        ElseIf (DATA_LOG_STATUS <> CAN_TX_OBJ.disable) Then
+        ElseIf (DATA_LOG_STATUS <> LogData_Running) Then
             'Need to start the replay
             Kvaser_Functions.manual_stop = False
             ToolStripStatusLabel2.Text = "Replay start"
             btn_stop_datalog.Select()
 
             DL_Index = 0
-            DATA_LOG_STATUS = CAN_TX_OBJ.disable
+            DATA_LOG_STATUS = LogData_Running
             Log_Data_Replay(Buf_LogData)
         End If
     End Sub
@@ -560,10 +560,9 @@ Public Class CAN3_Log_Replay
 
         Progressbar_Timer.Enabled = True
         ReDim tx_data(7)
-        ' Running is marked by disable, pausing by enable, and stopping or finishing by complete.
-        ' Setting disable here is also what lets a paused replay resume; left at enable, the loop
+        ' Setting running here is also what lets a paused replay resume; left at paused, the loop
         ' would save DL_Index and exit on its first pass.
-        DATA_LOG_STATUS = CAN_TX_OBJ.disable
+        DATA_LOG_STATUS = LogData_Running
         Application.DoEvents()
         Kvaser_Functions.QueryPerformanceFrequency(Kvaser_Functions.lfrequency)
         Kvaser_Functions.Flush_Transmit_Queue()
@@ -576,12 +575,12 @@ Public Class CAN3_Log_Replay
                 Exit For
             End If
 
-            If (DATA_LOG_STATUS.Equals(CAN_TX_OBJ.complete)) Then
+            If (DATA_LOG_STATUS.Equals(LogData_Stop)) Then
                 DL_Index = 0 'ready to replay from beginning
                 Exit Sub
             End If
 
-            If (DATA_LOG_STATUS.Equals(CAN_TX_OBJ.enable)) Then
+            If (DATA_LOG_STATUS.Equals(LogData_Pause)) Then
                 ' The frame at iLoop has not been sent yet, so a resume starts by sending it.
                 DL_Index = iLoop
                 Exit Sub
@@ -625,7 +624,7 @@ Public Class CAN3_Log_Replay
 
         Next
         DL_Index = 0
-        DATA_LOG_STATUS = CAN_TX_OBJ.complete
+        DATA_LOG_STATUS = LogData_Stop
         ToolStripStatusLabel2.Text = "Completed"
         Progressbar_Timer.Enabled = False
         ProgressBar1.Value = 0
@@ -647,10 +646,10 @@ Public Class CAN3_Log_Replay
     Private Sub btn_PauseResume_datalog_Click(sender As System.Object, _
             e As System.EventArgs) Handles btn_PauseResume_datalog.Click
 
-        ' Acts only while a replay is running; the loop sees enable on its next pass and saves its
-        ' position.
-        If (DATA_LOG_STATUS.Equals(CAN_TX_OBJ.disable)) Then
-            DATA_LOG_STATUS = CAN_TX_OBJ.enable
+        ' Acts only while a replay is running; the loop sees the pause on its next pass and saves
+        ' its position.
+        If (DATA_LOG_STATUS.Equals(LogData_Running)) Then
+            DATA_LOG_STATUS = LogData_Pause
             ToolStripStatusLabel2.Text = "Paused"
             Progressbar_Timer.Enabled = False
         End If
@@ -658,13 +657,13 @@ Public Class CAN3_Log_Replay
 
     Private Sub btn_stop_datalog_Click(sender As System.Object, _
             e As System.EventArgs) Handles btn_stop_datalog.Click
-        ' Stopping while paused also drops the resume point, because the next start sees complete
+        ' Stopping while paused also drops the resume point, because the next start sees the stop
         ' and begins at row 0.
-        If DATA_LOG_STATUS <> CAN_TX_OBJ.complete Then
+        If DATA_LOG_STATUS <> LogData_Stop Then
             manual_stop = True
             ToolStripStatusLabel2.Text = ""
             btn_PauseResume_datalog.Enabled = True
-            DATA_LOG_STATUS = CAN_TX_OBJ.complete
+            DATA_LOG_STATUS = LogData_Stop
             ToolStripStatusLabel2.Text = "Stop"
             Progressbar_Timer.Enabled = False
             ProgressBar1.Value = 0

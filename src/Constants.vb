@@ -11,16 +11,9 @@ Module Constants
     Public Const INI_File As Integer = 0        'LOADING IS DONE THROUGH INI FILE
     Public Const LOG_File As Integer = 1        'LOADING IS DONE THROUGH BOOT LOG
 
-    ' States of a data log replay, held in DATA_LOG_STATUS
-    Public Enum CAN_TX_OBJ
-        disable = LogData_Running   'REPLAY IS RUNNING
-        enable = LogData_Pause      'REPLAY IS PAUSED
-        complete = LogData_Stop     'REPLAY IS STOPPED OR FINISHED
-    End Enum
-
     ' Message flags passed on to canWrite
     Public Enum CAN_FORMAT
-        standard_id = 2             '11 BITS IDENTIFIER
-        extended_id = 4             '29 BITS IDENTIFIER
+        standard_id = canlibCLSNET.Canlib.canMSG_STD   '11 BITS IDENTIFIER
+        extended_id = canlibCLSNET.Canlib.canMSG_EXT   '29 BITS IDENTIFIER
     End Enum
 End Module

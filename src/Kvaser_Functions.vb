@@ -191,11 +191,10 @@ Module Kvaser_Functions
     End Function
 
     ''' <summary>
-    ''' Always sends 8 bytes with flag 2, the standard-identifier flag, so msg must hold at least 8
-    ''' bytes.
+    ''' Always sends 8 bytes with the standard-identifier flag, so msg must hold at least 8 bytes.
     ''' </summary>
     Public Function CAN_Write(ByVal id As Integer, ByVal msg() As Byte) As Boolean
-        tx_can_status = canlibCLSNET.Canlib.canWrite(tx_hnd0, id, msg, 8, 2)
+        tx_can_status = canlibCLSNET.Canlib.canWrite(tx_hnd0, id, msg, 8, canlibCLSNET.Canlib.canMSG_STD)
         If tx_can_status <> canlibCLSNET.Canlib.canStatus.canOK Then
             Return 0 'Return False 
         End If
