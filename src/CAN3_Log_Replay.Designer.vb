@@ -32,7 +32,7 @@ Partial Class CAN3_Log_Replay
         Me.ToolStripSeparator3 = New System.Windows.Forms.ToolStripSeparator
         Me.ToolStripMenuExportAsc = New System.Windows.Forms.ToolStripMenuItem
         Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator
-        Me.XitToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ExitToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.btn_PauseResume_datalog = New System.Windows.Forms.Button
         Me.btn_stop_datalog = New System.Windows.Forms.Button
         Me.btn_execute_datalog = New System.Windows.Forms.Button
@@ -60,7 +60,7 @@ Partial Class CAN3_Log_Replay
         '
         'FileToolStripMenuItem
         '
-        Me.FileToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.LoadDataLogFileToolStripMenuItem, Me.ToolStripSeparator1, Me.LoadDataAscFileToolStripMenuItem, Me.ToolStripSeparator3, Me.ToolStripMenuExportAsc, Me.ToolStripSeparator2, Me.XitToolStripMenuItem})
+        Me.FileToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.LoadDataLogFileToolStripMenuItem, Me.ToolStripSeparator1, Me.LoadDataAscFileToolStripMenuItem, Me.ToolStripSeparator3, Me.ToolStripMenuExportAsc, Me.ToolStripSeparator2, Me.ExitToolStripMenuItem})
         Me.FileToolStripMenuItem.Name = "FileToolStripMenuItem"
         Me.FileToolStripMenuItem.Size = New System.Drawing.Size(37, 20)
         Me.FileToolStripMenuItem.Text = "File"
@@ -98,11 +98,11 @@ Partial Class CAN3_Log_Replay
         Me.ToolStripSeparator2.Name = "ToolStripSeparator2"
         Me.ToolStripSeparator2.Size = New System.Drawing.Size(255, 6)
         '
-        'XitToolStripMenuItem
+        'ExitToolStripMenuItem
         '
-        Me.XitToolStripMenuItem.Name = "XitToolStripMenuItem"
-        Me.XitToolStripMenuItem.Size = New System.Drawing.Size(258, 22)
-        Me.XitToolStripMenuItem.Text = "Exit"
+        Me.ExitToolStripMenuItem.Name = "ExitToolStripMenuItem"
+        Me.ExitToolStripMenuItem.Size = New System.Drawing.Size(258, 22)
+        Me.ExitToolStripMenuItem.Text = "Exit"
         '
         'btn_PauseResume_datalog
         '
@@ -223,7 +223,7 @@ Partial Class CAN3_Log_Replay
     Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents LoadDataLogFileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents XitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents btn_PauseResume_datalog As System.Windows.Forms.Button
     Public WithEvents btn_stop_datalog As System.Windows.Forms.Button
     Public WithEvents btn_execute_datalog As System.Windows.Forms.Button

@@ -706,8 +706,8 @@ Public Class CAN3_Log_Replay
         Call btn_stop_datalog_Click(sender, e)
     End Sub
 
-    Private Sub XitToolStripMenuItem_Click(sender As System.Object, _
-            e As System.EventArgs) Handles XitToolStripMenuItem.Click
+    Private Sub ExitToolStripMenuItem_Click(sender As System.Object, _
+            e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
     End Sub
 

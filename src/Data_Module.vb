@@ -1191,17 +1191,17 @@ Add_Into_Database:
                     q_numValue.Minimum = 0
 
 
-                    Dim q_lblFormulaFuxValue As New Label
-                    q_lblFormulaFuxValue.Font = New Font("Comic Sans MS", 8, FontStyle.Regular)
-                    q_lblFormulaFuxValue.Location = New Point(q_btn2.Location.X, q_btn2.Location.Y + q_btn2.Height + 2)
-                    q_lblFormulaFuxValue.Text = "Formula: " + signal.CAN_SIGNAL_Formula + " = "
-                    q_lblFormulaFuxValue.AutoSize = True
-                    q_lblFormulaFuxValue.Refresh()
+                    Dim q_lblFormula As New Label
+                    q_lblFormula.Font = New Font("Comic Sans MS", 8, FontStyle.Regular)
+                    q_lblFormula.Location = New Point(q_btn2.Location.X, q_btn2.Location.Y + q_btn2.Height + 2)
+                    q_lblFormula.Text = "Formula: " + signal.CAN_SIGNAL_Formula + " = "
+                    q_lblFormula.AutoSize = True
+                    q_lblFormula.Refresh()
 
                     Dim q_lblFormula_Value As New Label
                     q_lblFormula_Value.Font = New Font("Comic Sans MS", 8, FontStyle.Regular)
                     q_lblFormula_Value.AutoSize = True
-                    q_lblFormula_Value.Location = New Point(q_lblFormulaFuxValue.Location.X + q_lblFormulaFuxValue.Width, q_lblFormulaFuxValue.Location.Y)
+                    q_lblFormula_Value.Location = New Point(q_lblFormula.Location.X + q_lblFormula.Width, q_lblFormula.Location.Y)
                     q_lblFormula_Value.TextAlign = ContentAlignment.TopRight
 
                     Dim q_lblFormula_unitValue As New Label
@@ -1223,7 +1223,7 @@ Add_Into_Database:
                     signal.CAN_SIGNAL_OBJECT(5) = q_lblFormula_Value
                     signal.CAN_SIGNAL_OBJECT(6) = q_lblFormula_unitValue
                     signal.CAN_SIGNAL_OBJECT(7) = q_btn2
-                    signal.CAN_SIGNAL_OBJECT(8) = q_lblFormulaFuxValue
+                    signal.CAN_SIGNAL_OBJECT(8) = q_lblFormula
                     signal.CAN_SIGNAL_OBJECT(9) = tbComment
                     signal.CAN_SIGNAL_OBJECT(10) = q_lblBitValue
                     signal.CAN_SIGNAL_OBJECT(11) = q_radiobtngrp
@@ -1470,11 +1470,11 @@ Add_Into_Database:
                     checkbox.ScrollAlwaysVisible = True
                     checkbox.Cursor = Cursors.Hand
 
-                    Dim treason As String = ""
+                    Dim reserve As String = ""
                     If Not (signal.CAN_FORMULA_DEFAULT_DESCRIPTION.Equals("") And signal.CAN_FORMULA_DEFAULT_VALUE.Equals(Int64.MaxValue)) Then
-                        treason += "  Conditional Value: " & vbCrLf & "    " + signal.CAN_FORMULA_DEFAULT_VALUE.ToString + " = " + signal.CAN_FORMULA_DEFAULT_DESCRIPTION & vbCrLf
+                        reserve += "  Conditional Value: " & vbCrLf & "    " + signal.CAN_FORMULA_DEFAULT_VALUE.ToString + " = " + signal.CAN_FORMULA_DEFAULT_DESCRIPTION & vbCrLf
                     End If
-                    treason += "  Data Value Description: " & vbCrLf
+                    reserve += "  Data Value Description: " & vbCrLf
 
                     ' One check item per bit, B0 first. A bit with no entry reads "Undefined
                     ' Value". With bits above 0 and no bit entries, CAN_SIGNAL_BIT_POSITION is
@@ -1486,12 +1486,12 @@ Add_Into_Database:
                             Dim temp As String
                             temp = "B" + countBits.ToString + ":" + signal.CAN_SIGNAL_BIT_DESCRIPTION(index)(0)
                             checkbox.Items.Add(temp)
-                            treason += "    " & temp & vbCrLf
+                            reserve += "    " & temp & vbCrLf
                         Else
                             Dim temp As String
                             temp = "B" + countBits.ToString + ":Undefined Value"
                             checkbox.Items.Add(temp)
-                            treason += "    " & temp & vbCrLf
+                            reserve += "    " & temp & vbCrLf
                         End If
                     Next
 
@@ -1499,8 +1499,8 @@ Add_Into_Database:
                         rtbSignalComment.Text = signal.Signal_Comment & vbCrLf
                     End If
 
-                    If (treason.TrimStart.TrimEnd.Equals("") = False) Then
-                        tbComment.Text = treason
+                    If (reserve.TrimStart.TrimEnd.Equals("") = False) Then
+                        tbComment.Text = reserve
                     End If
 
                     ' B layout: slot 1 is the CheckedListBox, and the lsb label comes before the
@@ -1619,27 +1619,27 @@ Add_Into_Database:
                     q_numValue.Minimum = 0
                     q_numValue.Visible = False
 
-                    Dim q_lblFormulaFuxValue As New Label
-                    q_lblFormulaFuxValue.Font = New Font("Comic Sans MS", 8, FontStyle.Regular)
+                    Dim q_lblFormula As New Label
+                    q_lblFormula.Font = New Font("Comic Sans MS", 8, FontStyle.Regular)
 
-                    q_lblFormulaFuxValue.Location = New Point(q_btn2.Location.X, q_btn2.Location.Y + q_btn2.Height + 2)
-                    q_lblFormulaFuxValue.Text = "Checksums = " & signal.CAN_SIGNAL_Formula
+                    q_lblFormula.Location = New Point(q_btn2.Location.X, q_btn2.Location.Y + q_btn2.Height + 2)
+                    q_lblFormula.Text = "Checksums = " & signal.CAN_SIGNAL_Formula
 
-                    CanSignalComment = q_lblFormulaFuxValue.Text
+                    CanSignalComment = q_lblFormula.Text
 
-                    q_lblFormulaFuxValue.AutoSize = True
-                    q_lblFormulaFuxValue.Refresh()
+                    q_lblFormula.AutoSize = True
+                    q_lblFormula.Refresh()
                     Application.DoEvents()
 
-                    Dim fsize As System.Drawing.Size = TextRenderer.MeasureText(q_lblFormulaFuxValue.Text, q_lblFormulaFuxValue.Font)
+                    Dim fsize As System.Drawing.Size = TextRenderer.MeasureText(q_lblFormula.Text, q_lblFormula.Font)
 
                     ' Places the live-update label 5 px after the measured formula text.
-                    Dim extra_size As Integer = q_lblFormulaFuxValue.Left + fsize.Width + 5
+                    Dim extra_size As Integer = q_lblFormula.Left + fsize.Width + 5
 
                     Dim q_lblNeedRefresh As New Label
                     q_lblNeedRefresh.Font = New Font("Comic Sans MS", 8, FontStyle.Regular)
                     q_lblNeedRefresh.AutoSize = True
-                    q_lblNeedRefresh.Location = New Point(extra_size, q_lblFormulaFuxValue.Location.Y)
+                    q_lblNeedRefresh.Location = New Point(extra_size, q_lblFormula.Location.Y)
                     q_lblNeedRefresh.TextAlign = ContentAlignment.TopRight
                     q_lblNeedRefresh.Text = "( Live Update )"
 
@@ -1663,7 +1663,7 @@ Add_Into_Database:
                     signal.CAN_SIGNAL_OBJECT(5) = q_lblNeedRefresh
                     signal.CAN_SIGNAL_OBJECT(6) = ulbSignalUnit
                     signal.CAN_SIGNAL_OBJECT(7) = q_btn2
-                    signal.CAN_SIGNAL_OBJECT(8) = q_lblFormulaFuxValue
+                    signal.CAN_SIGNAL_OBJECT(8) = q_lblFormula
                     signal.CAN_SIGNAL_OBJECT(9) = tbComment
                     signal.CAN_SIGNAL_OBJECT(10) = q_lblBitValue
                     signal.CAN_SIGNAL_OBJECT(11) = q_radiobtngrp

@@ -14,7 +14,7 @@ Public Class ReplayTests
                                                    Catch ex As Exception
                                                        failure = ex
                                                    End Try
-                                                   DirectCast(f, App.CAN3_Log_Replay).XitToolStripMenuItem.PerformClick()
+                                                   DirectCast(f, App.CAN3_Log_Replay).ExitToolStripMenuItem.PerformClick()
                                                End Sub)
         Dim frames As List(Of String()) = BusFrames(Sub() StartProgram(Sub(main)
                                                                            main.MI_Data_Replay.PerformClick()
