@@ -19,7 +19,7 @@ Public Class CAN3_Log_Replay
     ''' Array bounds are inclusive, so this holds nArraySize + 1 rows of 11 columns; the extra row
     ''' leaves room for the end marker after the last record.
     ''' </summary>
-    Dim Buf_LogData(nArraySize, 10) As UInt32
+    Dim Buf_LogData(nArraySize, nPosTime) As UInt32
     Public fileOpenDirectory As String = Application.StartupPath
     Private LogFileDirectory As String = ""
     ''' <summary>
@@ -107,7 +107,7 @@ Public Class CAN3_Log_Replay
 
             ' The end marker goes in row 0 before parsing, so an empty file leaves no records:
             ' replay ends at once and export writes only the header.
-            Buf_LogData(0, 0) = nDataEnd
+            Buf_LogData(0, nPosID) = nDataEnd
             If EOF(2) Then
                 MsgBox("The selected file is empty !", MsgBoxStyle.Information, "Warning")
             End If
@@ -292,7 +292,7 @@ Public Class CAN3_Log_Replay
             lbFileName.Text = "Loading."
             Loading_File_Timer.Enabled = True
 
-            Buf_LogData(0, 0) = nDataEnd
+            Buf_LogData(0, nPosID) = nDataEnd
             If EOF(2) Then
                 MsgBox("The selected file is empty !", MsgBoxStyle.Information, "Warning")
             End If
@@ -398,7 +398,7 @@ Public Class CAN3_Log_Replay
         
         ' The end marker always sits in the row right after the last record.
         Idx = Idx + 1
-        Buf_LogData(Idx, 0) = nDataEnd 'mark the end        
+        Buf_LogData(Idx, nPosID) = nDataEnd 'mark the end        
     End Sub
 
     '------------------------------------------------------------------------------------
@@ -432,7 +432,7 @@ Public Class CAN3_Log_Replay
         Next
 
         Idx = Idx + 1
-        Buf_LogData(Idx, 0) = nDataEnd 'mark the end        
+        Buf_LogData(Idx, nPosID) = nDataEnd 'mark the end        
     End Sub
 
     'Get the hex value, if no value is provided, return 0
@@ -571,7 +571,7 @@ Public Class CAN3_Log_Replay
         ' Length counts the elements of both dimensions, so it lies far beyond the row count; the
         ' nDataEnd check in column 0 is what ends the loop.
         For iLoop As Integer = DL_Index To data_log.Length - 1
-            If (data_log(iLoop, 0) = nDataEnd) Then
+            If (data_log(iLoop, nPosID) = nDataEnd) Then
                 Exit For
             End If
 
@@ -620,7 +620,7 @@ Public Class CAN3_Log_Replay
                 Data_Log_Transmit_Duration = temp_duration - Data_Log_Transmit_Duration
             End If
 
-            Transmit_With_Interval_Manual_Stop(data_log(iLoop, 0), data_log(iLoop, 1), tx_data, Data_Log_Transmit_Duration, 1, extend_message)
+            Transmit_With_Interval_Manual_Stop(data_log(iLoop, nPosID), data_log(iLoop, nPosDLC), tx_data, Data_Log_Transmit_Duration, 1, extend_message)
 
         Next
         DL_Index = 0
@@ -804,7 +804,7 @@ Public Class CAN3_Log_Replay
 
         For ii = 0 To nArraySize
             'check for the end of the file
-            If Buf_LogData(ii, 0) = nDataEnd Then
+            If Buf_LogData(ii, nPosID) = nDataEnd Then
                 Exit For
             End If
 
