@@ -96,9 +96,8 @@ Partial Public Class CAN3_Simulator
                 ' Add Tab Page
                 TC_CAN_Message.TabPages.Add(data_module.CAN_Database(j).CAN_TAB_PAGE)
                 ' Set Listview in each tab page
-                listview = New Windows.Forms.ListView
-                ' listview ends up referring to the signal table stored with this message, so the
-                ' selection handler and tooltip attach to that table.
+                ' listview refers to the signal table stored with this message, so the selection
+                ' handler and tooltip attach to that table.
                 listview = data_module.CAN_Database(j).CAN_SIGNAL_TABLE
                 AddHandler listview.SelectedIndexChanged, AddressOf listview_handle
                 ToolTip1.SetToolTip(listview, "Choose a Signal to adjust value below")
@@ -111,8 +110,7 @@ Partial Public Class CAN3_Simulator
                     Temp_Signal.CAN_SIGNAL_OBJECT = data_module.CAN_Database(j).CAN_SIGNALS(k).CAN_SIGNAL_OBJECT
                     Select Case Temp_Signal.CAN_SIGNAL_TYPE
                         Case "RC"   ' Rolling Counter
-                            'Add a timer object in each rolling counter signal at index 9
-                            timer1 = New Timer
+                            'Each rolling counter signal holds its timer object at index 9
                             timer1 = Temp_Signal.CAN_SIGNAL_OBJECT(9)
                             ' An interval of 0 is replaced by 100 ms. The text is only collected
                             ' into Error_Collection and is not shown here.
@@ -127,11 +125,7 @@ Partial Public Class CAN3_Simulator
                             Temp_Signal.CAN_GENERAL_DEFAULT_DESCRIPTION = Temp_Signal.CAN_FORMULA_DEFAULT_DESCRIPTION
                             Temp_Signal.CAN_GENERAL_DEFAULT_VALUE = Temp_Signal.CAN_FORMULA_DEFAULT_VALUE
                             AddHandler timer1.Tick, AddressOf rolling_counter_handle
-                            ' Create One scrollbar
-                            scrollbar = New HScrollBar
                             scrollbar = Temp_Signal.CAN_SIGNAL_OBJECT(1)
-                            ' Create One numericupdown
-                            numbox = New NumericUpDown
                             numbox = Temp_Signal.CAN_SIGNAL_OBJECT(4)
                             Temp_Signal.CAN_SIGNAL_OBJECT(1) = scrollbar
                             Temp_Signal.CAN_SIGNAL_OBJECT(4) = numbox
@@ -167,9 +161,7 @@ Partial Public Class CAN3_Simulator
                             AddHandler scrollbar.ValueChanged, AddressOf General_Scrollbar_Handle
                             AddHandler numbox.ValueChanged, AddressOf General_Numbox_Handle
                         Case "AC"   ' Alive Counter
-                            scrollbar = New HScrollBar
                             scrollbar = Temp_Signal.CAN_SIGNAL_OBJECT(1)
-                            numbox = New NumericUpDown
                             numbox = Temp_Signal.CAN_SIGNAL_OBJECT(4)
                             Temp_Signal.CAN_SIGNAL_OBJECT(1) = scrollbar
                             Temp_Signal.CAN_SIGNAL_OBJECT(4) = numbox
@@ -193,9 +185,7 @@ Partial Public Class CAN3_Simulator
                             AddHandler scrollbar.ValueChanged, AddressOf General_Scrollbar_Handle
                             AddHandler numbox.ValueChanged, AddressOf General_Numbox_Handle
                         Case "CS"   ' Constant Signal
-                            scrollbar = New HScrollBar
                             scrollbar = Temp_Signal.CAN_SIGNAL_OBJECT(1)
-                            numbox = New NumericUpDown
                             numbox = Temp_Signal.CAN_SIGNAL_OBJECT(4)
                             Temp_Signal.CAN_SIGNAL_OBJECT(1) = scrollbar
                             Temp_Signal.CAN_SIGNAL_OBJECT(4) = numbox
@@ -213,9 +203,7 @@ Partial Public Class CAN3_Simulator
                             AddHandler scrollbar.ValueChanged, AddressOf General_Scrollbar_Handle
                             AddHandler numbox.ValueChanged, AddressOf General_Numbox_Handle
                         Case "S"   ' Special Signal
-                            scrollbar = New HScrollBar
                             scrollbar = Temp_Signal.CAN_SIGNAL_OBJECT(1)
-                            numbox = New NumericUpDown
                             numbox = Temp_Signal.CAN_SIGNAL_OBJECT(4)
                             Temp_Signal.CAN_SIGNAL_OBJECT(1) = scrollbar
                             Temp_Signal.CAN_SIGNAL_OBJECT(4) = numbox
@@ -238,9 +226,7 @@ Partial Public Class CAN3_Simulator
                             AddHandler scrollbar.ValueChanged, AddressOf General_Scrollbar_Handle
                             AddHandler numbox.ValueChanged, AddressOf General_Numbox_Handle
                         Case "G"   ' General Signal
-                            scrollbar = New HScrollBar
                             scrollbar = Temp_Signal.CAN_SIGNAL_OBJECT(1)
-                            numbox = New NumericUpDown
                             numbox = Temp_Signal.CAN_SIGNAL_OBJECT(4)
                             Temp_Signal.CAN_SIGNAL_OBJECT(1) = scrollbar
                             Temp_Signal.CAN_SIGNAL_OBJECT(4) = numbox
@@ -262,9 +248,7 @@ Partial Public Class CAN3_Simulator
                             AddHandler scrollbar.ValueChanged, AddressOf General_Scrollbar_Handle
                             AddHandler numbox.ValueChanged, AddressOf General_Numbox_Handle
                         Case "F"   ' Formula Signal
-                            scrollbar = New HScrollBar
                             scrollbar = Temp_Signal.CAN_SIGNAL_OBJECT(1)
-                            numbox = New NumericUpDown
                             numbox = Temp_Signal.CAN_SIGNAL_OBJECT(4)
                             Temp_Signal.CAN_SIGNAL_OBJECT(1) = scrollbar
                             Temp_Signal.CAN_SIGNAL_OBJECT(4) = numbox
@@ -297,7 +281,6 @@ Partial Public Class CAN3_Simulator
                             AddHandler scrollbar.ValueChanged, AddressOf scrollbar_handle
                             AddHandler numbox.ValueChanged, AddressOf numbox_handle
                         Case "V"   ' Value Signal
-                            listbox = New ComboBox
                             listbox = Temp_Signal.CAN_SIGNAL_OBJECT(1)
                             Temp_Signal.CAN_SIGNAL_OBJECT(1) = listbox
                             ' Set Combobox Default item
@@ -338,7 +321,6 @@ Partial Public Class CAN3_Simulator
                         Case "B"   ' Bit Matrix Signal
                             '***** Changed in Version 1.3 about Bit Matrix Controls ****
                             ' Anytime User click the control, the CHECKLIST will simply be read. (Don't care what default value is).
-                            checklist = New CheckedListBox
                             checklist = Temp_Signal.CAN_SIGNAL_OBJECT(1)
                             Temp_Signal.CAN_SIGNAL_OBJECT(1) = checklist
                             Dim Sum_Temp_Value As Long = 0
