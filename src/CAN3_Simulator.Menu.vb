@@ -21,7 +21,7 @@ Partial Public Class CAN3_Simulator
 
         Const IntelForwardlsb As Integer = 0
         Const IntelForwardmsb As Integer = 1
-        Const MotorolaFowardlsb As Integer = 2
+        Const MotorolaForwardlsb As Integer = 2
         Const MotorolaForwardmsb As Integer = 3
         Const MotorolaBackwardlsb As Integer = 4
         Const MotorolaBackwardmsb As Integer = 5

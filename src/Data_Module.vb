@@ -11,7 +11,7 @@ Public Class Data_Module
     ''' <summary>
     ''' 0 Intel, 2 Motorola forward lsb, 4 Motorola backward lsb. Set from the file header line.
     ''' </summary>
-    Public DataNotation As Integer = 0
+    Public DataNotation As Integer = CAN3_Simulator.CAN3Format.IntelForwardlsb
     Public FileValidation As Boolean
     Public VersionValidation As Boolean
     Public Database_Ready As Boolean
@@ -54,7 +54,7 @@ Public Class Data_Module
         FileName = file_name
         Database_Ready = False
         FileValidation = False
-        DataNotation = 0
+        DataNotation = CAN3_Simulator.CAN3Format.IntelForwardlsb
         Project_Title = ""
 
         ' Load all the Data
@@ -219,14 +219,14 @@ Public Class Data_Module
 
                 Dim notation As String = line.Split(",")(3).TrimStart.TrimEnd
                 ' Only these three codes change DataNotation; any other text leaves it unchanged.
-                ' 0, 2 and 4 are also the only values Set_Raw_Data_value and Get_Raw_Data_Value
-                ' act on.
+                ' These three are also the only notations Set_Raw_Data_value and
+                ' Get_Raw_Data_Value act on.
                 If notation = "MN_FLSB" Then
-                    DataNotation = 2
+                    DataNotation = CAN3_Simulator.CAN3Format.MotorolaForwardlsb
                 ElseIf notation = "MN_BLSB" Then
-                    DataNotation = 4
+                    DataNotation = CAN3_Simulator.CAN3Format.MotorolaBackwardlsb
                 ElseIf notation = "IN_FLSB" Then
-                    DataNotation = 0
+                    DataNotation = CAN3_Simulator.CAN3Format.IntelForwardlsb
                 End If
             Catch ex As Exception
                 executed = False
@@ -1786,11 +1786,11 @@ Add_Into_Database:
                 ' The label reflects DataNotation at the time this header is read, so the file
                 ' header line has to come before the "@" lines.
                 Select Case DataNotation
-                    Case 2
+                    Case CAN3_Simulator.CAN3Format.MotorolaForwardlsb
                         can_message.CAN_NOTATION_LABEL.Text = "Data Notation: Motorola Forward lsb"
-                    Case 4
+                    Case CAN3_Simulator.CAN3Format.MotorolaBackwardlsb
                         can_message.CAN_NOTATION_LABEL.Text = "Data Notation: Motorola Backward lsb"
-                    Case 0
+                    Case CAN3_Simulator.CAN3Format.IntelForwardlsb
                         can_message.CAN_NOTATION_LABEL.Text = "Data Notation: Intel Standard (Forward lsb)"
                     Case Else
                         can_message.CAN_NOTATION_LABEL.Text = "Data Notation: Undefined"
@@ -1843,10 +1843,10 @@ Add_Into_Database:
     ''' <summary>
     ''' Writes the low bits of value into data at the signal position and leaves every other bit
     ''' unchanged. data is changed in place. Bits of value above bits are ignored. DataNotation
-    ''' picks the bit order, and any value other than 0, 2 or 4 leaves data as it was.
+    ''' picks the bit order, and any value other than the three notations leaves data as it was.
     ''' </summary>
     Public Sub Set_Raw_Data_value(ByVal value As Long, ByVal lsb As Integer, ByVal bits As Integer, ByRef data() As Byte, ByVal dlc As Integer)
-        If DataNotation.Equals(2) Then
+        If DataNotation.Equals(CAN3_Simulator.CAN3Format.MotorolaForwardlsb) Then
             ' Motorola Forward lsb
             Dim byte_pos As Integer
             Dim bit_pos As Integer
@@ -1878,7 +1878,7 @@ Add_Into_Database:
             Catch ex As Exception
                 Application.DoEvents()
             End Try
-        ElseIf DataNotation.Equals(4) Then
+        ElseIf DataNotation.Equals(CAN3_Simulator.CAN3Format.MotorolaBackwardlsb) Then
             ' Motorola Backward lsb
             Dim byte_pos As Integer
             Dim bit_pos As Integer
@@ -1903,7 +1903,7 @@ Add_Into_Database:
             Catch ex As Exception
                 Application.DoEvents()
             End Try
-        ElseIf DataNotation.Equals(0) Then
+        ElseIf DataNotation.Equals(CAN3_Simulator.CAN3Format.IntelForwardlsb) Then
             ' Intel Standard (Forward lsb)
             Dim byte_pos As Integer
             Dim bit_pos As Integer
@@ -1930,7 +1930,7 @@ Add_Into_Database:
     End Sub
 
     Public Function Get_Raw_Data_Value(ByVal lsb As Integer, ByVal bits As Integer, ByVal data() As Byte) As Long
-        If DataNotation.Equals(2) Then
+        If DataNotation.Equals(CAN3_Simulator.CAN3Format.MotorolaForwardlsb) Then
             ' Motorola Forward lsb
             Dim data_str As String = ""
             Dim temp_str As String = ""
@@ -1966,7 +1966,7 @@ Add_Into_Database:
             result = raw_value And CLng(Math.Pow(2, bits) - 1)
             Return result
         End If
-        If DataNotation.Equals(4) Then
+        If DataNotation.Equals(CAN3_Simulator.CAN3Format.MotorolaBackwardlsb) Then
             ' Motorola Backward lsb
             Dim data_str As String = ""
             Dim temp_str As String = ""
@@ -1994,7 +1994,7 @@ Add_Into_Database:
             result = raw_value And CLng(Math.Pow(2, bits) - 1)
             Return result
         End If
-        If DataNotation.Equals(0) Then
+        If DataNotation.Equals(CAN3_Simulator.CAN3Format.IntelForwardlsb) Then
             ' Intel Standard (Forward lsb)
             Dim data_str As String = ""
             Dim temp_str As String = ""
@@ -2022,7 +2022,7 @@ Add_Into_Database:
             result = raw_value And CLng(Math.Pow(2, bits) - 1)
             Return result
         End If
-        ' Reached only when DataNotation is not 0, 2 or 4.
+        ' Reached only when DataNotation is none of the three notations.
         Return 0
     End Function
 
