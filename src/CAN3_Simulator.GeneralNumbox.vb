@@ -6,7 +6,6 @@ Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 
 Partial Public Class CAN3_Simulator
-    Inherits System.Windows.Forms.Form
 
 	''' <summary>
 	''' Handles a change in a signal's numeric box on the selected message tab. The sender is

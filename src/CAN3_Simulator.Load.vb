@@ -5,7 +5,6 @@ Imports System.Threading
 Imports System.IO
 
 Partial Public Class CAN3_Simulator
-    Inherits System.Windows.Forms.Form
 
     Public WithEvents scrollbar As System.Windows.Forms.HScrollBar
     Public WithEvents numbox As System.Windows.Forms.NumericUpDown

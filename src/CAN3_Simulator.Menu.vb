@@ -4,8 +4,6 @@ Imports System.IO
 
 Partial Public Class CAN3_Simulator
 
-    Inherits System.Windows.Forms.Form
-
 #Region "Internal variable definition"
 
     '**********************************************************************************************************
@@ -36,19 +34,6 @@ Partial Public Class CAN3_Simulator
 
 
 #End Region
-
-#Region "Windows Controls"
-
-#End Region
-
-
-#Region "Variables "
-
-    ' declaration of tx module
-
-
-#End Region
-
 
     Private Delegate Sub ListBoxInvoke(ByVal id As Integer, ByVal index As Integer)
 

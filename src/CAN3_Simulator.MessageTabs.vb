@@ -1,8 +1,4 @@
 Partial Public Class CAN3_Simulator
-    Inherits System.Windows.Forms.Form
-
-    ' Variables
-
 
     Private Sub TC_CAN_Message_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TC_CAN_Message.SelectedIndexChanged
 

@@ -1,12 +1,4 @@
 Partial Public Class CAN3_Simulator
-    Inherits System.Windows.Forms.Form
-#Region "Windows Form Designer generated code "
-#End Region
-
-#Region "NumericUpDown event handles"
-
-#End Region
-
     ''' <summary>
     ''' Handles a value change on a signal's number box. It finds the signal owning the sender in
     ''' the message of the selected tab, then refreshes the table, labels and slider, and writes the

@@ -3,7 +3,6 @@ Option Explicit On
 Imports System.IO
 
 Partial Public Class CAN3_Simulator
-    Inherits System.Windows.Forms.Form
 
     ''' <summary>
     ''' Loads a parameter file chosen by the user and rebuilds the simulator from it. The old TX

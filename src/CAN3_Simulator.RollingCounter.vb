@@ -1,5 +1,4 @@
 Partial Public Class CAN3_Simulator
-    Inherits Form
 
     Private Sub rolling_counter_handle(sender As Object, e As EventArgs)
 

@@ -6,7 +6,6 @@ Imports System.Runtime.InteropServices.marshal
 Imports System.Threading
 
 Partial Public Class CAN3_Simulator
-    Inherits System.Windows.Forms.Form
 
     Private Sub checklist_handle(ByVal sender As Object, ByVal e As System.EventArgs)
 

@@ -1,7 +1,6 @@
 Imports canlibCLSNET
 
 Partial Public Class CAN3_Simulator
-    Inherits System.Windows.Forms.Form
 
     ''' <summary>
     ''' Handles edits from both a signal's text box and its value list. The sender is late-bound
