@@ -78,9 +78,6 @@ Module Kvaser_Functions
     Public Function ActivateCAN(ByVal hwChan As Integer, ByVal bRate As Integer, ByVal tseg1 As Integer, ByVal tseg2 As Integer, ByVal sjw As Integer, ByVal noOfSample As Integer) As Boolean
         'return true if activate KF_CAN sucessfully
         Try
-
-
-            Dim canData(7) As Byte
             ' The library must be initialized before any channel is opened.
             canlibCLSNET.Canlib.canInitializeLibrary()
 
@@ -121,9 +118,6 @@ Module Kvaser_Functions
     Public Function ActivateCAN(ByVal hwChan As Integer, ByVal bRate As Integer) As Boolean
         'return true if activate KF_CAN sucessfully
         Try
-
-
-            Dim canData(7) As Byte
             canlibCLSNET.Canlib.canInitializeLibrary()
 
             tx_hnd0 = canlibCLSNET.Canlib.canOpenChannel(hwChan, 0)
@@ -302,8 +296,7 @@ Module Kvaser_Functions
         If rx_can_status = canlibCLSNET.Canlib.canStatus.canOK Then
             Return msg
         End If
-        Dim msg_Empty As New KF_CAN_MESSAGE_TYPE
-        Return msg_Empty
+        Return New KF_CAN_MESSAGE_TYPE
     End Function
 
 
@@ -332,8 +325,7 @@ Module Kvaser_Functions
             Return msg  'True
         End If
 
-        Dim msg_Empty As New KF_CAN_MESSAGE_TYPE
-        Return msg_Empty
+        Return New KF_CAN_MESSAGE_TYPE
     End Function
 
 
@@ -365,7 +357,6 @@ Module Kvaser_Functions
         For i = 0 To noOfChannels - 3
             Dim i_eanHi As Integer = 0
             Dim eanHi As Integer = 0
-            Dim num_hardware As String = ""
 
             tx_can_status = canlibCLSNET.Canlib.canGetChannelData(i, 4, Value)
             tx_can_status = canlibCLSNET.Canlib.canGetChannelData(i, 5, eanHi)
